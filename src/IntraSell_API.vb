@@ -11,6 +11,8 @@ Public Class IntraSell_API
 
             AddHandler ModuleLog.LogEvent, AddressOf ShowInBox
 
+            intrasell.Init(GetConnString())
+
             Dim mandant As String = settings.Read("API_mandant")
 
             chkAPIAutomStarten.Checked = settings.ReadBoolean("API_auto_start")
@@ -132,7 +134,7 @@ Public Class IntraSell_API
     End Sub
 
     Private Sub HilfeToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles HilfeToolStripMenuItem.Click
-        System.Diagnostics.Process.Start("APIDocs.html")
+        If Type.GetType("Mono.Runtime") Is Nothing Then System.Diagnostics.Process.Start("APIDocs.html") Else Process.Start("xdg-open", "APIDocs.html")
     End Sub
 
     Private Sub GetRechnungToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles GetRechnungToolStripMenuItem.Click
@@ -170,4 +172,18 @@ End Class
 Public Class GetDokumentResponse
     Public Property DokumentName As String
     Public Property DokumentBase64 As String
+End Class
+
+Public Class ListeRechnungenRequest
+    Public Property KundenEmail As String
+End Class
+
+Public Class GetDokumentRequest
+    Public Property DokumentName As String
+End Class
+
+Public Class ReportRequest
+    Public Property ReportName As String
+    Public Property DatumVon As Date
+    Public Property DatumBis As Date
 End Class
