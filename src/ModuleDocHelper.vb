@@ -11,7 +11,7 @@ Public Module ModuleDocHelper
             Catch ex As Exception When attempt < attempts
                 Threading.Thread.Sleep(250)
             Catch ex As Exception
-                ModuleLog.Log($"Dokument {fileName} nicht lesbar: {ex.Message}")
+                HandleAppError(ex, $"ReadDocument {fileName}")
             End Try
         Next
         Return Nothing

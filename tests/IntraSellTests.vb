@@ -32,8 +32,14 @@ Public MustInherit Class ProgramTest
         Pump(500)
     End Sub
 
+    Protected ReadOnly Property ConnectionString As String
+        Get
+            Return Settings.Read("intrasell_daten_2_ConnectionString")
+        End Get
+    End Property
+
     Protected Function Sql(query As String, ParamArray values() As Object) As Object
-        Using conn As New MySqlConnection(Settings.Read("intrasell_daten_2_ConnectionString")), cmd As New MySqlCommand(query, conn)
+        Using conn As New MySqlConnection(ConnectionString), cmd As New MySqlCommand(query, conn)
             For i = 0 To values.Length - 1
                 cmd.Parameters.AddWithValue($"@p{i}", values(i))
             Next
@@ -58,9 +64,11 @@ Public MustInherit Class ProgramTest
         Loop
     End Sub
 
-    Protected Shared Function LogFile() As String
-        Return File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "IntraSell_API.log"))
-    End Function
+    ''' <summary>The line shows in the form's log box and stands in the log file.</summary>
+    Protected Sub AssertLogged(text As String)
+        Assert.True(WaitFor(Function() form.TextBoxMessages.Text.Contains(text)))
+        Assert.Contains(text, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "IntraSell_API.log")))
+    End Sub
 
     Protected Sub CloseForm()
         RemoveHandler ModuleLog.LogEvent, AddressOf form.ShowInBox
@@ -80,8 +88,7 @@ Public Class FormTests
     <Fact>
     Public Sub Start_WritesLogFileAndShowsItsLines()
         StartForm("t_start")
-        Assert.True(WaitFor(Function() form.TextBoxMessages.Text.Contains("abonniert t_start/api/+")))
-        Assert.Contains("abonniert t_start/api/+", LogFile())
+        AssertLogged("abonniert t_start/api/+")
     End Sub
 
     <Fact>
@@ -110,8 +117,7 @@ Public Class FormTests
     Public Sub UnknownCommand_IsLoggedInBoxAndFile()
         StartForm("t_unknown")
         form.ListeRechnungenToolStripMenuItem.PerformClick()
-        Assert.True(WaitFor(Function() form.TextBoxMessages.Text.Contains("Unbekannter Befehlstyp: rechnungen")))
-        Assert.Contains("Unbekannter Befehlstyp: rechnungen", LogFile())
+        AssertLogged("Unbekannter Befehlstyp: rechnungen")
     End Sub
 
     <Fact>
@@ -161,7 +167,7 @@ Public Class DispatcherTests
     Private ReadOnly dispatcher As New IntraSell_API.Dispatcher
 
     Public Sub New()
-        ModuleGlobal.intrasell.Init(Settings.Read("intrasell_daten_2_ConnectionString"))
+        ModuleGlobal.intrasell.Init(ConnectionString)
     End Sub
 
     <Fact>
@@ -201,7 +207,7 @@ Public Class DispatcherTests
         Assert.Equal(File.ReadAllBytes(pdf), Convert.FromBase64String(JObject.Parse(Received(0))("DokumentBase64").ToString))
 
         File.Delete(pdf)
-        ModuleGlobal.intrasell.Init(Settings.Read("intrasell_daten_2_ConnectionString"))
+        ModuleGlobal.intrasell.Init(ConnectionString)
         dispatcher.NewCommandDetected("rechnung", "")
         Pump(1000)
         Assert.Equal(1, Received.Count)
