@@ -25,7 +25,8 @@ Public Class Dispatcher
 
             Select Case cmdtyp
                 Case "rechnung"
-                    Dim rechnung As Adress = (From bst As Adress In ModuleGlobal.intrasell.Context.Adress.Distinct).FirstOrDefault()
+                    Dim anfrage As Adress = JsonConvert.DeserializeObject(Of Adress)(payload)
+                    Dim rechnung As Adress = (From bst As Adress In ModuleGlobal.intrasell.Context.Adress.Distinct Where bst.IDAdress = anfrage.IDAdress).FirstOrDefault()
                     payload = rechnung.ToJson
 
                     GetDokumentResponseVar = ModuleDocHelper.ReadDocument(rechnung.Webpdf, 4)
@@ -39,6 +40,7 @@ Public Class Dispatcher
                 Case "rechnungannahme"
                     Dim rechnung As Vorgang = JsonConvert.DeserializeObject(Of Vorgang)(payload)
                     Dim rechnungDb As Vorgang = intrasell.Context.Vorgang.Where(Function(x) x.IDVorgang = rechnung.IDVorgang).FirstOrDefault
+                    If rechnungDb Is Nothing Then rechnungDb = intrasell.Context.Vorgang.Add(New Vorgang With {.Typ = rechnung.Typ, .Nummer = rechnung.Nummer})
                     Dim Issuer As Adress
 
 

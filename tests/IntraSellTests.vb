@@ -181,34 +181,29 @@ Public Class DispatcherTests
     End Sub
 
     <Fact>
-    Public Sub Rechnungannahme_UnknownVorgang_LogsErrorAndSavesNothing()
+    Public Sub Rechnungannahme_NewVorgang_IsStoredWithItsAddress()
         Dim existing = Sql("INSERT INTO Adress (Webpdf) VALUES ('alt.pdf') RETURNING IDAdress")
-        Dim before = Sql("SELECT CONCAT(COUNT(*), '/', SUM(IDIssuer)) FROM Vorgang")
-        Dim logged As New List(Of String)
-        Dim onLog As ModuleLog.LogEventEventHandler = AddressOf logged.Add
-        AddHandler ModuleLog.LogEvent, onLog
-        dispatcher.NewCommandDetected("rechnungannahme", $"{{""IDVorgang"":-1,""Issuer"":{{""IDAdress"":{existing}}}}}")
-        RemoveHandler ModuleLog.LogEvent, onLog
-        Assert.Contains(logged, Function(line) line.StartsWith("Fehler in dispatch command rechnungannahme"))
-        Assert.Equal(CStr(before), CStr(Sql("SELECT CONCAT(COUNT(*), '/', SUM(IDIssuer)) FROM Vorgang")))
+        Dim nummer = CInt(Sql("SELECT COALESCE(MAX(Nummer), 0) + 1 FROM Vorgang"))
+        dispatcher.NewCommandDetected("rechnungannahme", $"{{""IDVorgang"":-1,""Typ"":""RE"",""Nummer"":{nummer},""Issuer"":{{""IDAdress"":{existing}}}}}")
+        Assert.Equal(CInt(existing), CInt(Sql("SELECT IDIssuer FROM Vorgang WHERE Typ = 'RE' AND Nummer = @p0", nummer)))
     End Sub
 
     <Fact>
-    Public Sub Rechnung_SendsTheFirstAddressesDocumentOrNothing()
+    Public Sub Rechnung_SendsTheRequestedAddressesDocumentOrNothing()
         Dim pdf = Path.GetTempFileName()
         File.WriteAllBytes(pdf, {37, 80, 68, 70, 0, 255, 128})
         Sql("INSERT INTO Adress (Webpdf) VALUES ('')")
-        Sql("UPDATE Adress SET Webpdf = @p0 ORDER BY IDAdress LIMIT 1", pdf)
+        Dim requested = Sql("INSERT INTO Adress (Webpdf) VALUES (@p0) RETURNING IDAdress", pdf)
         Listen("rechnungzurückgabe-2")
         dispatcher.mqtt = listener
-        dispatcher.NewCommandDetected("rechnung", "")
+        dispatcher.NewCommandDetected("rechnung", $"{{""IDAdress"":{requested}}}")
         Assert.True(WaitFor(Function() Received.Count = 1))
         Assert.Equal(pdf, CStr(JObject.Parse(Received(0))("DokumentName")))
         Assert.Equal(File.ReadAllBytes(pdf), Convert.FromBase64String(JObject.Parse(Received(0))("DokumentBase64").ToString))
 
         File.Delete(pdf)
         ModuleGlobal.intrasell.Init(ConnectionString)
-        dispatcher.NewCommandDetected("rechnung", "")
+        dispatcher.NewCommandDetected("rechnung", $"{{""IDAdress"":{requested}}}")
         Pump(1000)
         Assert.Equal(1, Received.Count)
     End Sub
