@@ -194,16 +194,17 @@ Public Class DispatcherTests
         File.WriteAllBytes(pdf, {37, 80, 68, 70, 0, 255, 128})
         Sql("INSERT INTO Adress (Webpdf) VALUES ('')")
         Dim requested = Sql("INSERT INTO Adress (Webpdf) VALUES (@p0) RETURNING IDAdress", pdf)
+        Dim request = $"{{""IDAdress"":{requested}}}"
         Listen("rechnungzurückgabe-2")
         dispatcher.mqtt = listener
-        dispatcher.NewCommandDetected("rechnung", $"{{""IDAdress"":{requested}}}")
+        dispatcher.NewCommandDetected("rechnung", request)
         Assert.True(WaitFor(Function() Received.Count = 1))
         Assert.Equal(pdf, CStr(JObject.Parse(Received(0))("DokumentName")))
         Assert.Equal(File.ReadAllBytes(pdf), Convert.FromBase64String(JObject.Parse(Received(0))("DokumentBase64").ToString))
 
         File.Delete(pdf)
         ModuleGlobal.intrasell.Init(ConnectionString)
-        dispatcher.NewCommandDetected("rechnung", $"{{""IDAdress"":{requested}}}")
+        dispatcher.NewCommandDetected("rechnung", request)
         Pump(1000)
         Assert.Equal(1, Received.Count)
     End Sub
