@@ -10,10 +10,8 @@ Imports System.Data.Entity
 Public Class Dispatcher
     Public mqtt As ucMqttSubscriber
 
-    Public Sub New()
-    End Sub
     Public Sub NewCommandDetected(cmdtyp As String, payload As String)
-        Dim GetDokumentResponseVar As GetDokumentResponse
+        Dim dokument As GetDokumentResponse
 
         Try
 
@@ -26,13 +24,12 @@ Public Class Dispatcher
             Select Case cmdtyp
                 Case "rechnung"
                     Dim anfrage As Adress = JsonConvert.DeserializeObject(Of Adress)(payload)
-                    Dim rechnung As Adress = (From bst As Adress In ModuleGlobal.intrasell.Context.Adress.Distinct Where bst.IDAdress = anfrage.IDAdress).FirstOrDefault()
-                    payload = rechnung.ToJson
+                    Dim adresse As Adress = (From x As Adress In ModuleGlobal.intrasell.Context.Adress.Distinct Where x.IDAdress = anfrage.IDAdress).FirstOrDefault()
 
-                    GetDokumentResponseVar = ModuleDocHelper.ReadDocument(rechnung.Webpdf, 4)
+                    dokument = ModuleDocHelper.ReadDocument(adresse.Webpdf, 4)
 
-                    If Not GetDokumentResponseVar Is Nothing Then
-                        mqtt.SendMessage("rechnungzurückgabe-2", GetDokumentResponseVar.ToJson)
+                    If Not dokument Is Nothing Then
+                        mqtt.SendMessage("rechnungzurückgabe-2", dokument.ToJson)
                     End If
 
                 Case "auftragsannahme"
