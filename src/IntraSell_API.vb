@@ -134,18 +134,18 @@ Public Class IntraSell_API
     End Sub
 
     Private Sub HilfeToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles HilfeToolStripMenuItem.Click
-        If Type.GetType("Mono.Runtime") Is Nothing Then System.Diagnostics.Process.Start("APIDocs.html") Else Process.Start("xdg-open", "APIDocs.html")
+        If Type.GetType("Mono.Runtime") Is Nothing Then System.Diagnostics.Process.Start("APIDocs.html") Else System.Diagnostics.Process.Start("xdg-open", "APIDocs.html")
     End Sub
 
     Private Sub GetRechnungToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles GetRechnungToolStripMenuItem.Click
 
         Try
 
-            Dim Typ As String = InputBox("Typ-Nunummer eingeben", "Vorgang abrufen", "AU-10030")
+            Dim typNummer As String = InputBox("Typ-Nunummer eingeben", "Vorgang abrufen", "AU-10030")
             Dim mandant As String = settings.Read("API_mandant")
             Dim daten = New GetVorgangRequest With {
-                       .Typ = Typ.Split("-"c)(0),
-                       .Nummer = Integer.Parse(Typ.Split("-"c)(1))
+                       .Typ = typNummer.Split("-"c)(0),
+                       .Nummer = Integer.Parse(typNummer.Split("-"c)(1))
                 }
             Dim payload As String = Newtonsoft.Json.JsonConvert.SerializeObject(daten, Newtonsoft.Json.Formatting.Indented)
 
